@@ -127,6 +127,16 @@ Public Class AlriVanService
     'Required by the Component Designer
     Private components As System.ComponentModel.IContainer
 
+    Public Sub New()
+        MyBase.New()
+
+        ' This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        ' Add any initialization after the InitializeComponent() call.
+
+    End Sub
+
     Protected Overrides Sub OnStart(ByVal args() As String)
 
         MyThread = New System.Threading.Thread(AddressOf KeepCounting)
@@ -180,14 +190,6 @@ Public Class AlriVanService
 
                 End If
 
-                AddPermissions()
-
-                GetPassword()
-
-                Errors = 0
-
-                FileName = ""
-
                 If Not System.IO.Directory.Exists(LogFolder) Then
                     MkDir(LogFolder)
                 End If
@@ -195,6 +197,14 @@ Public Class AlriVanService
                 If Not System.IO.File.Exists(Log) Then
                     System.IO.File.Create(Log).Dispose()
                 End If
+
+                AddPermissions()
+
+                GetPassword()
+
+                Errors = 0
+
+                FileName = ""
 
                 If I = "" Then
                     I = My.Computer.FileSystem.ReadAllText(Log, System.Text.Encoding.ASCII).ToString
@@ -459,7 +469,7 @@ Public Class AlriVanService
 
             Dim FullPathName As String = files.ElementAtOrDefault(x).FullName
 
-            Dim FullName2 As String = Replace(FullPathName, (BackupFolder & "\"), "")
+            Dim FullName2 As String = files.ElementAtOrDefault(x).Name
 
             FileName = FullName2
 
@@ -1436,7 +1446,7 @@ Public Class AlriVanService
             For Each fi In aryFi
 
                 FileNameVersions = fi.FullName
-                FileNameVersionsBlank = Replace(FileNameVersions, (My.Application.Info.DirectoryPath & "\"), "")
+                FileNameVersionsBlank = fi.Name
                 Dim FVI2 As FileVersionInfo = FileVersionInfo.GetVersionInfo(FileNameVersions)
                 VersionsOfTheFile = FVI2.FileVersion.Split(" ")(0).ToString
                 VersionsText = VersionsText & "<tr><td>" & FileNameVersionsBlank & "</td><td style=""text-align: center;"">" & VersionsOfTheFile & "</td></tr>"
@@ -1448,7 +1458,7 @@ Public Class AlriVanService
 
             For Each fi1 In aryFi1
                 FileNameVersions = fi1.FullName
-                FileNameVersionsBlank = Replace(FileNameVersions, (My.Application.Info.DirectoryPath & "\"), "")
+                FileNameVersionsBlank = fi1.Name
                 Dim FVI3 As FileVersionInfo = FileVersionInfo.GetVersionInfo(FileNameVersions)
                 VersionsOfTheFile = FVI3.FileVersion.Split(" ")(0).ToString
                 VersionsText = VersionsText & "<tr><td>" & FileNameVersionsBlank & "</td><td style=""text-align: center;"">" & VersionsOfTheFile & "</td></tr>"

@@ -67,7 +67,6 @@ Public Class AlriVanServiceUpdater
                     UpdaterEnabled = Registry.LocalMachine.OpenSubKey("SOFTWARE\Wow6432Node\AlriVan", False).GetValue("UpdaterEnabled")
 
                 End If
-                AddPermissions()
                 If System.IO.Directory.Exists(LogFolder) = False Then
                     MkDir(LogFolder)
                 End If
@@ -76,6 +75,7 @@ Public Class AlriVanServiceUpdater
                     File.Create(Log).Dispose()
 
                 End If
+                AddPermissions()
                 If I = "" Then
                     I = My.Computer.FileSystem.ReadAllText(Log, System.Text.Encoding.ASCII).ToString()
                 End If
@@ -305,7 +305,7 @@ Public Class AlriVanServiceUpdater
             Dim email = builder.Create
 
             Using smtp = New Limilabs.Client.SMTP.Smtp
-                smtp.SSLConfiguration.EnabledSslProtocols = Security.Authentication.SslProtocols.Tls12
+                smtp.SSLConfiguration.EnabledSslProtocols = System.Security.Authentication.SslProtocols.Tls12
                 smtp.Connect("mail.agenturserver.de")
 
                 smtp.StartTLS()
@@ -351,11 +351,11 @@ Public Class AlriVanServiceUpdater
 
         Try
 
-            Dim FileInfoVersions As New DirectoryInfo("C:\Program Files (x86)\AlriVan\AlriVanService")
+            Dim FileInfoVersions As New DirectoryInfo(My.Application.Info.DirectoryPath)
 
             For Each FileVersions2 As FileInfo In FileInfoVersions.GetFiles("*.exe")
                 FileNameVersions = FileVersions2.FullName
-                FileNameVersionsBlank = Replace(FileNameVersions, "C:\Program Files (x86)\AlriVan\AlriVanService\", "")
+                FileNameVersionsBlank = FileVersions2.Name
 
                 Dim versionInfo = FileVersionInfo.GetVersionInfo(FileNameVersions)
                 VersionsOfTheFile = versionInfo.FileVersion.Split(" ")(0).ToString
@@ -364,7 +364,7 @@ Public Class AlriVanServiceUpdater
             Next
             For Each FileVersions2 As FileInfo In FileInfoVersions.GetFiles("*.dll")
                 FileNameVersions = FileVersions2.FullName
-                FileNameVersionsBlank = Replace(FileNameVersions, "C:\Program Files (x86)\AlriVan\AlriVanService\", "")
+                FileNameVersionsBlank = FileVersions2.Name
                 Dim versionInfo = FileVersionInfo.GetVersionInfo(FileNameVersions)
                 VersionsOfTheFile = versionInfo.FileVersion.Split(" ")(0).ToString
                 VersionsText = VersionsText & "<tr><td>" & FileNameVersionsBlank & "</td><td style=" & Chr(34) & "text-align: center;" & Chr(34) & ">" & VersionsOfTheFile & "</td></tr>"
