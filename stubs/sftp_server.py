@@ -8,6 +8,7 @@ upload, stat, download, list, remove and rename. The host key is made at start.
     sftp_server.py --root DIR --user USER:PASSWORD [--user ...] [--port 22]
 """
 import argparse
+import logging
 import os
 import socket
 import threading
@@ -139,6 +140,7 @@ def main():
     os.makedirs(args.root, exist_ok=True)
     Folder.root = os.path.abspath(args.root)
     logins = dict(pair.split(":", 1) for pair in args.user)
+    logging.getLogger("paramiko").setLevel(logging.CRITICAL)  # a port probe without SSH is no error
     host_key = paramiko.RSAKey.generate(2048)
     listener = socket.socket(socket.AF_INET, socket.SOCK_STREAM)
     listener.setsockopt(socket.SOL_SOCKET, socket.SO_REUSEADDR, 1)
