@@ -42,6 +42,7 @@ Public Class StandIns
         For Each server In Servers
             If Not server.HasExited Then server.Kill()
         Next
+        Directory.Delete(Folder, True)
     End Sub
 
     Public Shared Function Start(program As String, ParamArray args() As String) As Process
