@@ -3,7 +3,7 @@
 
 An SSH server with the SFTP subsystem (Debian's python3-paramiko) on 127.0.0.1, port 22 by default.
 It takes password logins for the user/password pairs given and serves one folder: make a folder,
-upload, stat, download, list, remove and rename. The host key is made at start.
+upload, stat, download and list. The host key is made at start.
 
     sftp_server.py --root DIR --user USER:PASSWORD [--user ...] [--port 22]
 """
@@ -90,30 +90,9 @@ class Folder(paramiko.SFTPServerInterface):
         handle.writefile = f
         return handle
 
-    def remove(self, path):
-        try:
-            os.remove(self.local(path))
-            return SFTP_OK
-        except OSError as error:
-            return sftp_error(error)
-
-    def rename(self, oldpath, newpath):
-        try:
-            os.rename(self.local(oldpath), self.local(newpath))
-            return SFTP_OK
-        except OSError as error:
-            return sftp_error(error)
-
     def mkdir(self, path, attr):
         try:
             os.mkdir(self.local(path))
-            return SFTP_OK
-        except OSError as error:
-            return sftp_error(error)
-
-    def rmdir(self, path):
-        try:
-            os.rmdir(self.local(path))
             return SFTP_OK
         except OSError as error:
             return sftp_error(error)

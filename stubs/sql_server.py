@@ -19,10 +19,10 @@ import socketserver
 import sqlite3
 import struct
 
-PRELOGIN, LOGIN7, SQL_BATCH, RPC, ATTENTION, RESPONSE = 0x12, 0x10, 0x01, 0x03, 0x06, 0x04
+PRELOGIN, LOGIN7, SQL_BATCH, RPC, RESPONSE = 0x12, 0x10, 0x01, 0x03, 0x04
 DONE, DONEPROC, ERROR, LOGINACK, ENVCHANGE, RETURNSTATUS = 0xFD, 0xFE, 0xAA, 0xAD, 0xE3, 0x79
-DONE_ERROR, DONE_COUNT, DONE_ATTN = 0x02, 0x10, 0x20
-NVARCHAR, NCHAR = 0xE7, 0xEF
+DONE_ERROR, DONE_COUNT = 0x02, 0x10
+NVARCHAR = 0xE7
 SP_EXECUTESQL = 10
 TDS_7_4 = 0x74000004
 COLLATION = bytes([0x09, 0x04, 0xD0, 0x00, 0x34])
@@ -79,16 +79,7 @@ class Reader:
         return self.take(self.unpack("<B") * 2).decode("utf-16-le")
 
 
-def read_nvarchar(reader, max_length):
-    if max_length == 0xFFFF:  # nvarchar(max): partially length-prefixed chunks
-        if reader.unpack("<Q") == 0xFFFFFFFFFFFFFFFF:
-            return None
-        parts = []
-        while True:
-            size = reader.unpack("<I")
-            if size == 0:
-                return b"".join(parts).decode("utf-16-le")
-            parts.append(reader.take(size))
+def read_nvarchar(reader):
     size = reader.unpack("<H")
     return None if size == 0xFFFF else reader.take(size).decode("utf-16-le")
 
@@ -97,12 +88,7 @@ def parse_rpc(payload):
     """Returns the statement and the parameters of an sp_executesql call."""
     reader = Reader(payload)
     reader.skip_all_headers()
-    name_length = reader.unpack("<H")
-    if name_length != 0xFFFF:
-        name = reader.take(name_length * 2).decode("utf-16-le")
-        if name.lower().split(".")[-1] != "sp_executesql":
-            raise SqlError(2812, 16, "Could not find stored procedure '%s'." % name, 62)
-    elif reader.unpack("<H") != SP_EXECUTESQL:
+    if reader.unpack("<H") != 0xFFFF or reader.unpack("<H") != SP_EXECUTESQL:
         raise SqlError(2812, 16, "Could not find stored procedure.", 62)
     reader.take(2)  # option flags
     values = []
@@ -110,13 +96,12 @@ def parse_rpc(payload):
         name = reader.b_varchar()
         reader.take(1)  # status flags
         kind = reader.unpack("<B")
-        if kind not in (NVARCHAR, NCHAR):
+        if kind != NVARCHAR:
             raise SqlError(8016, 16, "The incoming tabular data stream (TDS) remote procedure call (RPC) protocol"
                                      " stream is incorrect. Parameter %d (\"%s\"): Data type 0x%02X is unknown."
                            % (len(values) + 1, name, kind))
-        max_length = reader.unpack("<H")
-        reader.take(5)  # collation
-        values.append((name, read_nvarchar(reader, max_length)))
+        reader.take(2 + 5)  # maximum length, collation
+        values.append((name, read_nvarchar(reader)))
     statement = values[0][1]
     return statement, {name.lower(): value for name, value in values[2:]}
 
@@ -271,8 +256,6 @@ class Connection(socketserver.BaseRequestHandler):
                 except SqlError as error:
                     self.send(error_token(error) + done_token(DONE, DONE_ERROR))
                     return
-            elif kind == ATTENTION:
-                self.send(done_token(DONE, DONE_ATTN))
             elif kind in (SQL_BATCH, RPC) and database is not None:
                 final = DONE if kind == SQL_BATCH else DONEPROC
                 try:

@@ -92,21 +92,20 @@ Namespace Limilabs.Client.SMTP
         Public ReadOnly Property SSLConfiguration As New SslConfiguration
 
         ''' <summary>
-        ''' MailKit opens the connection and negotiates STARTTLS in one call, so the connection is
-        ''' opened by StartTLS, or by UseBestLogin when no STARTTLS was asked for.
+        ''' MailKit opens the connection and negotiates STARTTLS in one call, so StartTLS opens it.
         ''' </summary>
         Public Sub Connect(host As String)
             Me.Host = host
         End Sub
 
         Public Sub StartTLS()
-            Open(SecureSocketOptions.StartTls)
+            Client.SslProtocols = SSLConfiguration.EnabledSslProtocols
+            ' The mail servers that this stand-in reaches here present self-signed certificates.
+            Client.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) True
+            Client.Connect(Host, DefaultPort, SecureSocketOptions.StartTls)
         End Sub
 
         Public Sub UseBestLogin(user As String, password As String)
-            If Not Client.IsConnected Then
-                Open(SecureSocketOptions.None)
-            End If
             Client.Authenticate(user, password)
         End Sub
 
@@ -122,13 +121,6 @@ Namespace Limilabs.Client.SMTP
 
         Public Sub Dispose() Implements IDisposable.Dispose
             Client.Dispose()
-        End Sub
-
-        Private Sub Open(options As SecureSocketOptions)
-            Client.SslProtocols = SSLConfiguration.EnabledSslProtocols
-            ' The mail servers that this stand-in reaches here present self-signed certificates.
-            Client.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) True
-            Client.Connect(Host, DefaultPort, options)
         End Sub
 
     End Class
