@@ -49,6 +49,7 @@ Public Class BackupTests
         Assert.Equal("info@service-desk.example", report.Cc.Mailboxes.Single().Address)
         Assert.Equal("✘", StandIns.Mark(report.HtmlBody, "Backup has been created"))
         Assert.Equal("✘", StandIns.Mark(report.HtmlBody, "Process done without issues"))
+        Assert.Equal("✘", StandIns.Mark(report.HtmlBody, "Database has been cleaned up (only on the 15th of a month)"))
         Dim log = File.ReadAllText(service.FilePath("Logs/AlriVanLog.log"))
         Assert.Contains("Error at BackupDB System.Data.SqlClient.SqlException", log)
         Assert.Contains("Login failed for user 'backup'.", log)

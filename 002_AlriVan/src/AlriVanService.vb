@@ -374,8 +374,8 @@ Public Class AlriVanService
 
                         If DateTime.Now.ToString("dd") = RefreshDate Then
 
-                            ShrinkDB()
                             DatabaseCleanedUp = 1
+                            ShrinkDB()
 
                         End If
 
