@@ -170,6 +170,7 @@ Public Class ServiceFolder
 
     ''' <summary>Starts AlriVanService with ExecutionTime set to the minute its first loop runs in.</summary>
     Public Sub StartAtExecutionTime()
+        If DateTime.Now.TimeOfDay >= New TimeSpan(23, 58, 0) Then Threading.Thread.Sleep(DateTime.Today.AddDays(1).AddSeconds(1) - DateTime.Now)
         If DateTime.Now.Second > 45 Then Threading.Thread.Sleep((61 - DateTime.Now.Second) * 1000)
         SetValue("SOFTWARE\AlriVan", "ExecutionTime", DateTime.Now.ToString("HH:mm"))
         Start("AlriVan.exe")
