@@ -50,6 +50,13 @@ Public Class BraleRenTests
         Using form = RunCheck("OTHERHOST\SQLEXPRESS", "4.8.04084")
             Assert.Equal("red ✘", Mark(form, "Label5"))
         End Using
+        ' Without the application's key there is no server to compare: a cross, not a crash.
+        Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Autocrib")
+        Using form As New BraleRen.Form1()
+            form.Show()
+            CType(form.Controls("Button2"), Button).PerformClick()
+            Assert.Equal("red ✘", Mark(form, "Label5"))
+        End Using
     End Sub
 
     <Fact>

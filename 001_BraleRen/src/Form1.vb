@@ -17,9 +17,9 @@ Public Class Form1
         ' read first and the plain path only when it is absent.
         keyRead = Registry.LocalMachine.OpenSubKey("SOFTWARE\WOW6432Node\Autocrib\Paths")
         If keyRead Is Nothing Then
-            Server = (Registry.LocalMachine.OpenSubKey("SOFTWARE\Autocrib\Paths", False).GetValue("SERVER")).ToUpper
+            Server = UCase(Registry.LocalMachine.OpenSubKey("SOFTWARE\Autocrib\Paths", False)?.GetValue("SERVER"))
         Else
-            Server = (Registry.LocalMachine.OpenSubKey("SOFTWARE\Wow6432Node\Autocrib\Paths", False).GetValue("SERVER")).ToUpper
+            Server = UCase(Registry.LocalMachine.OpenSubKey("SOFTWARE\Wow6432Node\Autocrib\Paths", False)?.GetValue("SERVER"))
         End If
         DotNetVersion = (Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full", False).GetValue("Version")).ToUpper
         ' SERVER may name a SQL instance, so only the host before the first separator is compared,
@@ -48,7 +48,7 @@ Public Class Form1
         End Try
         ' Server was upper-cased when read, so every candidate is upper-cased too, including the
         ' literal "(local)".
-        If substring = strHostName.ToUpper Or substring = strIPAddress.ToUpper Or substring = "(local)".ToUpper Then
+        If substring.Equals(strHostName?.ToUpper) Or substring.Equals(strIPAddress?.ToUpper) Or substring = "(local)".ToUpper Then
             Label5.ForeColor = Color.Green
             Label5.Text = "✔"
         Else
@@ -74,6 +74,7 @@ Public Class Form1
             ' The constructor connects at once and holds the form until it succeeds or fails; any
             ' exception, from name lookup, refusal or timeout, shows a cross.
             tcpclientSFTP = New Net.Sockets.TcpClient(hostnameSFTP, portSFTP)
+            tcpclientSFTP.Close()
             Label8.ForeColor = Color.Green
             Label8.Text = "✔"
         Catch ex As Exception
@@ -84,6 +85,7 @@ Public Class Form1
             hostnameSMTP = "mail.agenturserver.de" 'DNS name of the server
             portSMTP = 587 'port to connect
             tcpclientSMTP = New Net.Sockets.TcpClient(hostnameSMTP, portSMTP)
+            tcpclientSMTP.Close()
             Label7.ForeColor = Color.Green
             Label7.Text = "✔"
         Catch ex As Exception
