@@ -437,7 +437,7 @@ Public Class AlriVanService
 
                 End If
 
-                Thread.Sleep(60000)
+                Thread.Sleep(60000 - Int(DateTime.Now.TimeOfDay.TotalMilliseconds Mod 60000))
 
             Catch ep As Exception
 
