@@ -715,7 +715,10 @@ Public Class AlriVanService
 
                 End Using
 
-            Catch
+            Catch ep As Exception
+
+                I = I & "Error at SendNotificationEmail " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+                File.WriteAllText(Log, I)
 
             End Try
 
