@@ -1351,7 +1351,11 @@ Public Class AlriVanService
                     sftp.DownloadFile("/UpdatesDoNotDelete/QuavaTro/QuavaTro.zip", fileStream)
                 End Using
 
-            Catch
+            Catch ep As Exception
+
+                I = I & "Error at DownloadNewProgramFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+                File.WriteAllText(Log, I)
+                File.Delete(NewProgramFiles)
 
             End Try
 

@@ -251,8 +251,10 @@ Public Class AlriVanServiceUpdater
                 Using fs = File.Create(NewProgramFiles)
                     client2.DownloadFile("/UpdatesDoNotDelete/AlriVan/AlriVan.zip", fs)
                 End Using
-            Catch
-
+            Catch ex As Exception
+                I = I & "Error at DownloadNewProgramFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+                File.WriteAllText(Log, I)
+                File.Delete(NewProgramFiles)
             End Try
 
             client2.Disconnect()
