@@ -476,6 +476,7 @@ Public Class AlriVanService
             Dim sftp As SftpClient
 
             sftp = New SftpClient("sftp.storage-host.example", 22, "<SFTP_USER>", "<SFTP_PASSWORD>")
+            Using sftp
 
             sftp.ConnectionInfo.Timeout = TimeSpan.FromSeconds(30)
             sftp.Connect()
@@ -506,6 +507,7 @@ Public Class AlriVanService
             FileOnSFTPExists = sftp.Exists("/" & CustomerName.ToString & "/" & FileName & "")
 
             sftp.Disconnect()
+            End Using
 
             Me.Dispose()
 
@@ -960,7 +962,7 @@ Public Class AlriVanService
 
             If WinAuth = "0" Then
 
-                Dim Con1 = New System.Data.SqlClient.SqlConnection("Data Source=" & Server & ";Initial Catalog=""" & Database & """;Persist Security Info=True;User ID=" & User & ";Password=" & PW & "")
+                Using Con1 = New System.Data.SqlClient.SqlConnection("Data Source=" & Server & ";Initial Catalog=""" & Database & """;Persist Security Info=True;User ID=" & User & ";Password=" & PW & "")
                 Con1.Open()
 
                 cmd.CommandType = Data.CommandType.Text
@@ -976,10 +978,11 @@ Public Class AlriVanService
                 cmd.Dispose()
 
                 Con1.Close()
+                End Using
 
             ElseIf WinAuth = "1" Then
 
-                Dim Con1 = New System.Data.SqlClient.SqlConnection("Data Source=" & Server & ";Initial Catalog=""" & Database & """;Persist Security Info=True;Integrated Security=SSPI")
+                Using Con1 = New System.Data.SqlClient.SqlConnection("Data Source=" & Server & ";Initial Catalog=""" & Database & """;Persist Security Info=True;Integrated Security=SSPI")
                 Con1.Open()
 
                 cmd.CommandType = Data.CommandType.Text
@@ -995,6 +998,7 @@ Public Class AlriVanService
                 cmd.Dispose()
 
                 Con1.Close()
+                End Using
 
             End If
 
@@ -1114,7 +1118,7 @@ Public Class AlriVanService
 
             If WinAuth = "0" Then
 
-                Dim Con1 = New System.Data.SqlClient.SqlConnection("Data Source=" & Server & ";Initial Catalog=""" & Database & """;Persist Security Info=True;User ID=" & User & ";Password=" & PW & "")
+                Using Con1 = New System.Data.SqlClient.SqlConnection("Data Source=" & Server & ";Initial Catalog=""" & Database & """;Persist Security Info=True;User ID=" & User & ";Password=" & PW & "")
                 Con1.Open()
 
                 cmd.CommandType = Data.CommandType.Text
@@ -1141,10 +1145,11 @@ Public Class AlriVanService
                 cmd.Dispose()
 
                 Con1.Close()
+                End Using
 
             ElseIf WinAuth = "1" Then
 
-                Dim Con1 = New System.Data.SqlClient.SqlConnection("Data Source=" & Server & ";Initial Catalog=""" & Database & """;Persist Security Info=True;Integrated Security=SSPI")
+                Using Con1 = New System.Data.SqlClient.SqlConnection("Data Source=" & Server & ";Initial Catalog=""" & Database & """;Persist Security Info=True;Integrated Security=SSPI")
                 Con1.Open()
 
                 cmd.CommandType = Data.CommandType.Text
@@ -1171,6 +1176,7 @@ Public Class AlriVanService
                 cmd.Dispose()
 
                 Con1.Close()
+                End Using
 
             End If
 
@@ -1341,6 +1347,7 @@ Public Class AlriVanService
             Dim sftp As SftpClient
 
             sftp = New SftpClient("sftp.storage-host.example", 22, "<SFTP_USER>", "<SFTP_PASSWORD>")
+            Using sftp
 
             sftp.ConnectionInfo.Timeout = TimeSpan.FromSeconds(30)
             sftp.Connect()
@@ -1360,6 +1367,7 @@ Public Class AlriVanService
             End Try
 
             sftp.Disconnect()
+            End Using
 
             Me.Dispose()
 

@@ -242,7 +242,7 @@ Public Class AlriVanServiceUpdater
     End Sub
     Private Sub DownloadNewProgramFiles()
         Try
-            Dim client2 As SftpClient = New SftpClient("updates.example", 22, "SFTP_USER", "SFTP_PASSWORD")
+            Using client2 As SftpClient = New SftpClient("updates.example", 22, "SFTP_USER", "SFTP_PASSWORD")
             client2.ConnectionInfo.Timeout = TimeSpan.FromSeconds(30)
 
             client2.Connect()
@@ -258,6 +258,7 @@ Public Class AlriVanServiceUpdater
             End Try
 
             client2.Disconnect()
+            End Using
             Dispose()
         Catch ex As Exception
             I = I & "Error at DownloadNewProgramFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
