@@ -717,10 +717,9 @@ Public Class AlriVanService
 
                 End Using
 
-            Catch ep As Exception
+            Catch
 
-                I = I & "Error at SendNotificationEmail " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-                File.WriteAllText(Log, I)
+                Throw
 
             End Try
 
@@ -1358,11 +1357,10 @@ Public Class AlriVanService
                     sftp.DownloadFile("/UpdatesDoNotDelete/QuavaTro/QuavaTro.zip", fileStream)
                 End Using
 
-            Catch ep As Exception
+            Catch
 
-                I = I & "Error at DownloadNewProgramFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-                File.WriteAllText(Log, I)
                 File.Delete(NewProgramFiles)
+                Throw
 
             End Try
 

@@ -251,10 +251,9 @@ Public Class AlriVanServiceUpdater
                 Using fs = File.Create(NewProgramFiles)
                     client2.DownloadFile("/UpdatesDoNotDelete/AlriVan/AlriVan.zip", fs)
                 End Using
-            Catch ex As Exception
-                I = I & "Error at DownloadNewProgramFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
-                File.WriteAllText(Log, I)
+            Catch
                 File.Delete(NewProgramFiles)
+                Throw
             End Try
 
             client2.Disconnect()
