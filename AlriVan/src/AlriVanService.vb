@@ -60,7 +60,7 @@ Public Class AlriVanService
 
     Private ReadOnly RefreshDate As String = "15"
 
-    Private I As String
+    Private LogText As String
 
     Private FileName As String
 
@@ -206,8 +206,8 @@ Public Class AlriVanService
 
                 FileName = ""
 
-                If I = "" Then
-                    I = My.Computer.FileSystem.ReadAllText(Log, System.Text.Encoding.ASCII).ToString
+                If LogText = "" Then
+                    LogText = My.Computer.FileSystem.ReadAllText(Log, System.Text.Encoding.ASCII).ToString
                 End If
 
                 If Not Directory.Exists(BackupFolder) Then
@@ -441,13 +441,13 @@ Public Class AlriVanService
 
             Catch ep As Exception
 
-                I = I & "Error " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-                File.WriteAllText(Log, I)
+                LogText = LogText & "Error " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+                File.WriteAllText(Log, LogText)
 
                 If ep.ToString.Contains("Thread was being aborted") Then
 
-                    I = I & "Backup services has been restarted = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-                    File.WriteAllText(Log, I)
+                    LogText = LogText & "Backup services has been restarted = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+                    File.WriteAllText(Log, LogText)
 
                 End If
 
@@ -513,8 +513,8 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            I = I & "Error at SendZipToFTP " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at SendZipToFTP " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 
@@ -540,8 +540,8 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            I = I & "Error at CheckBackupZipFilesStructure " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at CheckBackupZipFilesStructure " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 
@@ -567,8 +567,8 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            I = I & "Error at CheckBackupBakFilesStructure " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at CheckBackupBakFilesStructure " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 
@@ -727,8 +727,8 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            I = I & "Error at SendNotificationEmail " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at SendNotificationEmail " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 
@@ -948,8 +948,8 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            I = I & "Error at GetPassword " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at GetPassword " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 
@@ -1005,8 +1005,8 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            I = I & "Error at BackupDB " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at BackupDB " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 
@@ -1038,8 +1038,8 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            I = I & "Error at ZipBakFile " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at ZipBakFile " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 
@@ -1081,8 +1081,8 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            I = I & "Error at DeleteOldZipFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at DeleteOldZipFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 
@@ -1104,8 +1104,8 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            I = I & "Error at DeleteBakFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at DeleteBakFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 
@@ -1185,8 +1185,8 @@ Public Class AlriVanService
 
             DatabaseCleanedUp = 0
 
-            I = I & "Error at ShrinkDB " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at ShrinkDB " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 
@@ -1212,8 +1212,8 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            I = I & "Error at AddPermissions " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at AddPermissions " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 
@@ -1255,8 +1255,8 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            I = I & "Error at UpdateProgramFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at UpdateProgramFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 
@@ -1277,8 +1277,8 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            I = I & "Error at CopyNewProgramFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at CopyNewProgramFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 
@@ -1299,8 +1299,8 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            I = I & "Error at DeleteFilesInUpdateFolder " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at DeleteFilesInUpdateFolder " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 
@@ -1332,8 +1332,8 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            I = I & "Error at UnzipNewProgramFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at UnzipNewProgramFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 
@@ -1371,8 +1371,8 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            I = I & "Error at DownloadNewProgramFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at DownloadNewProgramFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 
@@ -1396,8 +1396,8 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            I = I & "Error at CheckWhetherNewVersionIsAvailable " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at CheckWhetherNewVersionIsAvailable " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 
@@ -1441,8 +1441,8 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            I = I & "Error at SendNotificationEmail " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at SendNotificationEmail " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 
@@ -1481,8 +1481,8 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            I = I & "Error at GetVersionsOfAllFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at GetVersionsOfAllFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 

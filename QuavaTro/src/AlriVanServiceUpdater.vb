@@ -13,7 +13,7 @@ Public Class AlriVanServiceUpdater
     Inherits System.ServiceProcess.ServiceBase
 
     Private MyThread As Thread
-    Dim I As String
+    Dim LogText As String
     ReadOnly LogFolder As String = My.Application.Info.DirectoryPath & "\Logs"
     ReadOnly Log As String = My.Application.Info.DirectoryPath & "\Logs\QuavaTroLog.log"
 
@@ -76,8 +76,8 @@ Public Class AlriVanServiceUpdater
 
                 End If
                 AddPermissions()
-                If I = "" Then
-                    I = My.Computer.FileSystem.ReadAllText(Log, System.Text.Encoding.ASCII).ToString()
+                If LogText = "" Then
+                    LogText = My.Computer.FileSystem.ReadAllText(Log, System.Text.Encoding.ASCII).ToString()
                 End If
 
                 If System.IO.Directory.Exists(UpdateFolder) = False Then
@@ -141,11 +141,11 @@ Public Class AlriVanServiceUpdater
                 VersionsText = ""
                 Thread.Sleep(10800000)
             Catch ex As Exception
-                I = I & "Error " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
-                File.WriteAllText(Log, I)
+                LogText = LogText & "Error " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+                File.WriteAllText(Log, LogText)
                 If ex.ToString.Contains("Thread was being aborted") Then
-                    I = I & "Backup services has been restarted = " & Date.Now & vbCrLf & vbCrLf.ToString
-                    File.WriteAllText(Log, I)
+                    LogText = LogText & "Backup services has been restarted = " & Date.Now & vbCrLf & vbCrLf.ToString
+                    File.WriteAllText(Log, LogText)
 
                 End If
 
@@ -177,8 +177,8 @@ Public Class AlriVanServiceUpdater
             Thread.Sleep(5000)
             Dispose()
         Catch ex As Exception
-            I = I & "Error at UpdateProgramFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at UpdateProgramFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
 
@@ -194,8 +194,8 @@ Public Class AlriVanServiceUpdater
             Next
             Dispose()
         Catch ex As Exception
-            I = I & "Error at CopyNewProgramFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at CopyNewProgramFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
     End Sub
@@ -211,8 +211,8 @@ Public Class AlriVanServiceUpdater
             Next
             Dispose()
         Catch ex As Exception
-            I = I & "Error at DeleteFilesInUpdateFolder " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at DeleteFilesInUpdateFolder " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
     End Sub
@@ -235,8 +235,8 @@ Public Class AlriVanServiceUpdater
             Thread.Sleep(5000)
             Dispose()
         Catch ex As Exception
-            I = I & "Error at UnzipNewProgramFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at UnzipNewProgramFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
     End Sub
@@ -260,8 +260,8 @@ Public Class AlriVanServiceUpdater
             End Using
             Dispose()
         Catch ex As Exception
-            I = I & "Error at DownloadNewProgramFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at DownloadNewProgramFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
         End Try
 
     End Sub
@@ -278,8 +278,8 @@ Public Class AlriVanServiceUpdater
             End If
             Dispose()
         Catch ex As Exception
-            I = I & "Error at CheckWhetherNewVersionIsAvailable " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at CheckWhetherNewVersionIsAvailable " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
     End Sub
@@ -321,8 +321,8 @@ Public Class AlriVanServiceUpdater
 
             Dispose()
         Catch ex As Exception
-            I = I & "Error at SendNotificationEmail " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at SendNotificationEmail " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
     End Sub
@@ -340,8 +340,8 @@ Public Class AlriVanServiceUpdater
 
             Dispose()
         Catch ex As Exception
-            I = I & "Error at AddPermissions " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at AddPermissions " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
         End Try
     End Sub
     Dim FileNameVersions As String
@@ -376,8 +376,8 @@ Public Class AlriVanServiceUpdater
             Dispose()
 
         Catch ex As Exception
-            I = I & "Error at GetVersionsOfAllFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
-            File.WriteAllText(Log, I)
+            LogText = LogText & "Error at GetVersionsOfAllFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+            File.WriteAllText(Log, LogText)
 
         End Try
     End Sub
