@@ -207,7 +207,7 @@ Public Class AlriVanService
                 FileName = ""
 
                 If LogText = "" Then
-                    LogText = My.Computer.FileSystem.ReadAllText(Log, System.Text.Encoding.ASCII).ToString
+                    LogText = My.Computer.FileSystem.ReadAllText(Log, System.Text.Encoding.ASCII)
                 End If
 
                 If Not Directory.Exists(BackupFolder) Then
@@ -441,12 +441,12 @@ Public Class AlriVanService
 
             Catch ep As Exception
 
-                LogText = LogText & "Error " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+                LogText = LogText & "Error " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
                 File.WriteAllText(Log, LogText)
 
                 If ep.ToString.Contains("Thread was being aborted") Then
 
-                    LogText = LogText & "Backup services has been restarted = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+                    LogText = LogText & "Backup services has been restarted = " & System.DateTime.Now & vbCrLf & vbCrLf
                     File.WriteAllText(Log, LogText)
 
                 End If
@@ -513,7 +513,7 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            LogText = LogText & "Error at SendZipToFTP " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            LogText = LogText & "Error at SendZipToFTP " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -540,7 +540,7 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            LogText = LogText & "Error at CheckBackupZipFilesStructure " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            LogText = LogText & "Error at CheckBackupZipFilesStructure " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -567,7 +567,7 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            LogText = LogText & "Error at CheckBackupBakFilesStructure " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            LogText = LogText & "Error at CheckBackupBakFilesStructure " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -644,7 +644,7 @@ Public Class AlriVanService
                     builder.Subject = "Backup creation notification - " & CustomerName.ToString
                     builder.Html = "<html>" & vbCrLf &
          "<body>" & vbCrLf &
-         "<h3>The backup has been created successfully on " & System.DateTime.Now.ToString("dd/MM/yyyy").ToString & " at the end user " & CustomerName.ToString & ".</h3>" & vbCrLf &
+         "<h3>The backup has been created successfully on " & System.DateTime.Now.ToString("dd/MM/yyyy") & " at the end user " & CustomerName.ToString & ".</h3>" & vbCrLf &
          "<br>" & vbCrLf &
          "<table width=100% border=1 cellspacing=0 cellpadding=0>" & vbCrLf &
          "<tr>" & vbCrLf &
@@ -654,7 +654,7 @@ Public Class AlriVanService
          NotificationText &
          "</table>" & vbCrLf &
          "<br><br>" & vbCrLf &
-         "<p>The file name of the backup on the SFTP-Sever is " & FileName.ToString() & vbCrLf &
+         "<p>The file name of the backup on the SFTP-Sever is " & FileName & vbCrLf &
          "</p>" & vbCrLf &
          "</body>" & vbCrLf &
          "</html>"
@@ -667,7 +667,7 @@ Public Class AlriVanService
 
                     builder.Html = "<html>" & vbCrLf &
          "<body>" & vbCrLf &
-         "<h3>The backup task has had problems on " & System.DateTime.Now.ToString("dd/MM/yyyy").ToString & " at the end user " & CustomerName.ToString & ".</h3>" & vbCrLf &
+         "<h3>The backup task has had problems on " & System.DateTime.Now.ToString("dd/MM/yyyy") & " at the end user " & CustomerName.ToString & ".</h3>" & vbCrLf &
          "<br>" & vbCrLf &
          "<table width=100% border=1 cellspacing=0 cellpadding=0>" & vbCrLf &
          "<tr>" & vbCrLf &
@@ -727,7 +727,7 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            LogText = LogText & "Error at SendNotificationEmail " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            LogText = LogText & "Error at SendNotificationEmail " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -948,7 +948,7 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            LogText = LogText & "Error at GetPassword " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            LogText = LogText & "Error at GetPassword " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -967,7 +967,7 @@ Public Class AlriVanService
                 cmd.CommandType = Data.CommandType.Text
                 cmd.Parameters.Clear()
                 cmd.Parameters.AddWithValue("@DatabaseName", Database.ToString)
-                cmd.Parameters.AddWithValue("@BackupFile", BackupFolder.ToString & "\" & Database.ToString & "_" & System.DateTime.Now.ToString("dd.MM.yyyy_HH-mm").ToString & ".bak")
+                cmd.Parameters.AddWithValue("@BackupFile", BackupFolder & "\" & Database.ToString & "_" & System.DateTime.Now.ToString("dd.MM.yyyy_HH-mm") & ".bak")
                 cmd.CommandText = "BACKUP DATABASE @DatabaseName To  DISK = @BackupFile WITH NOFORMAT, INIT, NAME = N'Backup AutoCrib DB', SKIP, NOREWIND, NOUNLOAD"
 
                 cmd.Connection = Con1
@@ -987,7 +987,7 @@ Public Class AlriVanService
                 cmd.CommandType = Data.CommandType.Text
                 cmd.Parameters.Clear()
                 cmd.Parameters.AddWithValue("@DatabaseName", Database.ToString)
-                cmd.Parameters.AddWithValue("@BackupFile", BackupFolder.ToString & "\" & Database.ToString & "_" & System.DateTime.Now.ToString("dd.MM.yyyy_HH-mm").ToString & ".bak")
+                cmd.Parameters.AddWithValue("@BackupFile", BackupFolder & "\" & Database.ToString & "_" & System.DateTime.Now.ToString("dd.MM.yyyy_HH-mm") & ".bak")
                 cmd.CommandText = "BACKUP DATABASE @DatabaseName To  DISK = @BackupFile WITH NOFORMAT, INIT, NAME = N'Backup AutoCrib DB', SKIP, NOREWIND, NOUNLOAD"
 
                 cmd.Connection = Con1
@@ -1005,7 +1005,7 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            LogText = LogText & "Error at BackupDB " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            LogText = LogText & "Error at BackupDB " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -1029,7 +1029,7 @@ Public Class AlriVanService
                 zip.UseZip64WhenSaving = Zip64Option.AsNecessary
 
                 zip.AddFile(FullPathName, "")
-                zip.Save(BackupFolder & "\" & Database & "_" & System.DateTime.Now.ToString("dd.MM.yyyy_HH-mm").ToString & ".zip")
+                zip.Save(BackupFolder & "\" & Database & "_" & System.DateTime.Now.ToString("dd.MM.yyyy_HH-mm") & ".zip")
                 zip.Dispose()
 
             End Using
@@ -1038,7 +1038,7 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            LogText = LogText & "Error at ZipBakFile " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            LogText = LogText & "Error at ZipBakFile " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -1081,7 +1081,7 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            LogText = LogText & "Error at DeleteOldZipFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            LogText = LogText & "Error at DeleteOldZipFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -1104,7 +1104,7 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            LogText = LogText & "Error at DeleteBakFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            LogText = LogText & "Error at DeleteBakFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -1185,7 +1185,7 @@ Public Class AlriVanService
 
             DatabaseCleanedUp = 0
 
-            LogText = LogText & "Error at ShrinkDB " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            LogText = LogText & "Error at ShrinkDB " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -1196,7 +1196,7 @@ Public Class AlriVanService
 
         Try
 
-            Sid2 = TryCast(Sid.Translate(GetType(System.Security.Principal.NTAccount)), System.Security.Principal.NTAccount).ToString
+            Sid2 = Sid.Translate(GetType(NTAccount)).ToString
 
             Dim dInfo As New DirectoryInfo(My.Application.Info.DirectoryPath)
             Dim dSecurity2 As New DirectorySecurity()
@@ -1212,7 +1212,7 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            LogText = LogText & "Error at AddPermissions " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            LogText = LogText & "Error at AddPermissions " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -1255,7 +1255,7 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            LogText = LogText & "Error at UpdateProgramFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            LogText = LogText & "Error at UpdateProgramFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -1277,7 +1277,7 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            LogText = LogText & "Error at CopyNewProgramFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            LogText = LogText & "Error at CopyNewProgramFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -1299,7 +1299,7 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            LogText = LogText & "Error at DeleteFilesInUpdateFolder " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            LogText = LogText & "Error at DeleteFilesInUpdateFolder " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -1332,7 +1332,7 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            LogText = LogText & "Error at UnzipNewProgramFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            LogText = LogText & "Error at UnzipNewProgramFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -1371,7 +1371,7 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            LogText = LogText & "Error at DownloadNewProgramFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            LogText = LogText & "Error at DownloadNewProgramFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -1384,19 +1384,19 @@ Public Class AlriVanService
 
             If System.IO.File.Exists(ProgramFile) Then
                 Dim FVI1 As FileVersionInfo = FileVersionInfo.GetVersionInfo(ProgramFile)
-                ProgramVersion = FVI1.FileVersion.Split(" ")(0).ToString
+                ProgramVersion = FVI1.FileVersion.Split(" ")(0)
             End If
 
             If System.IO.File.Exists(NewProgramFile) Then
                 Dim FVI2 As FileVersionInfo = FileVersionInfo.GetVersionInfo(NewProgramFile)
-                NewProgramVersion = FVI2.FileVersion.Split(" ")(0).ToString
+                NewProgramVersion = FVI2.FileVersion.Split(" ")(0)
             End If
 
             Me.Dispose()
 
         Catch ep As Exception
 
-            LogText = LogText & "Error at CheckWhetherNewVersionIsAvailable " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            LogText = LogText & "Error at CheckWhetherNewVersionIsAvailable " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -1441,7 +1441,7 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            LogText = LogText & "Error at SendNotificationEmail " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            LogText = LogText & "Error at SendNotificationEmail " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -1461,7 +1461,7 @@ Public Class AlriVanService
                 FileNameVersions = fi.FullName
                 FileNameVersionsBlank = fi.Name
                 Dim FVI2 As FileVersionInfo = FileVersionInfo.GetVersionInfo(FileNameVersions)
-                VersionsOfTheFile = FVI2.FileVersion.Split(" ")(0).ToString
+                VersionsOfTheFile = FVI2.FileVersion.Split(" ")(0)
                 VersionsText = VersionsText & "<tr><td>" & FileNameVersionsBlank & "</td><td style=""text-align: center;"">" & VersionsOfTheFile & "</td></tr>"
 
             Next
@@ -1473,7 +1473,7 @@ Public Class AlriVanService
                 FileNameVersions = fi1.FullName
                 FileNameVersionsBlank = fi1.Name
                 Dim FVI3 As FileVersionInfo = FileVersionInfo.GetVersionInfo(FileNameVersions)
-                VersionsOfTheFile = FVI3.FileVersion.Split(" ")(0).ToString
+                VersionsOfTheFile = FVI3.FileVersion.Split(" ")(0)
                 VersionsText = VersionsText & "<tr><td>" & FileNameVersionsBlank & "</td><td style=""text-align: center;"">" & VersionsOfTheFile & "</td></tr>"
             Next
 
@@ -1481,7 +1481,7 @@ Public Class AlriVanService
 
         Catch ep As Exception
 
-            LogText = LogText & "Error at GetVersionsOfAllFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf.ToString & vbCrLf.ToString
+            LogText = LogText & "Error at GetVersionsOfAllFiles " & ep.ToString & " = " & System.DateTime.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try

@@ -77,7 +77,7 @@ Public Class AlriVanServiceUpdater
                 End If
                 AddPermissions()
                 If LogText = "" Then
-                    LogText = My.Computer.FileSystem.ReadAllText(Log, System.Text.Encoding.ASCII).ToString()
+                    LogText = My.Computer.FileSystem.ReadAllText(Log, System.Text.Encoding.ASCII)
                 End If
 
                 If System.IO.Directory.Exists(UpdateFolder) = False Then
@@ -141,10 +141,10 @@ Public Class AlriVanServiceUpdater
                 VersionsText = ""
                 Thread.Sleep(10800000)
             Catch ex As Exception
-                LogText = LogText & "Error " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+                LogText = LogText & "Error " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf
                 File.WriteAllText(Log, LogText)
                 If ex.ToString.Contains("Thread was being aborted") Then
-                    LogText = LogText & "Backup services has been restarted = " & Date.Now & vbCrLf & vbCrLf.ToString
+                    LogText = LogText & "Backup services has been restarted = " & Date.Now & vbCrLf & vbCrLf
                     File.WriteAllText(Log, LogText)
 
                 End If
@@ -177,7 +177,7 @@ Public Class AlriVanServiceUpdater
             Thread.Sleep(5000)
             Dispose()
         Catch ex As Exception
-            LogText = LogText & "Error at UpdateProgramFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+            LogText = LogText & "Error at UpdateProgramFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -194,7 +194,7 @@ Public Class AlriVanServiceUpdater
             Next
             Dispose()
         Catch ex As Exception
-            LogText = LogText & "Error at CopyNewProgramFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+            LogText = LogText & "Error at CopyNewProgramFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -211,7 +211,7 @@ Public Class AlriVanServiceUpdater
             Next
             Dispose()
         Catch ex As Exception
-            LogText = LogText & "Error at DeleteFilesInUpdateFolder " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+            LogText = LogText & "Error at DeleteFilesInUpdateFolder " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -235,7 +235,7 @@ Public Class AlriVanServiceUpdater
             Thread.Sleep(5000)
             Dispose()
         Catch ex As Exception
-            LogText = LogText & "Error at UnzipNewProgramFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+            LogText = LogText & "Error at UnzipNewProgramFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -260,7 +260,7 @@ Public Class AlriVanServiceUpdater
             End Using
             Dispose()
         Catch ex As Exception
-            LogText = LogText & "Error at DownloadNewProgramFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+            LogText = LogText & "Error at DownloadNewProgramFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
         End Try
 
@@ -270,15 +270,15 @@ Public Class AlriVanServiceUpdater
         Try
             If File.Exists(ProgramFile) Then
                 Dim CurrentVersion = FileVersionInfo.GetVersionInfo(ProgramFile)
-                ProgramVersion = CurrentVersion.FileVersion.Split(" ")(0).ToString
+                ProgramVersion = CurrentVersion.FileVersion.Split(" ")(0)
             End If
             If File.Exists(NewProgramFile) Then
                 Dim NewVersion = FileVersionInfo.GetVersionInfo(NewProgramFile)
-                NewProgramVersion = NewVersion.FileVersion.Split(" ")(0).ToString
+                NewProgramVersion = NewVersion.FileVersion.Split(" ")(0)
             End If
             Dispose()
         Catch ex As Exception
-            LogText = LogText & "Error at CheckWhetherNewVersionIsAvailable " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+            LogText = LogText & "Error at CheckWhetherNewVersionIsAvailable " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -296,7 +296,7 @@ Public Class AlriVanServiceUpdater
 <body>
 <h3>The AlriVanService has been updated to version " & NewProgramVersion & " at the end user " & CustomerName.ToString & ".</h3>
 <br>
-<table width=" & "100%" & " border=1 cellspacing=0 cellpadding=0>
+<table width=100% border=1 cellspacing=0 cellpadding=0>
 <tr>
 <th style=text-align:left>File:</th>
 <th style=text-align:left>Version:</th>
@@ -321,7 +321,7 @@ Public Class AlriVanServiceUpdater
 
             Dispose()
         Catch ex As Exception
-            LogText = LogText & "Error at SendNotificationEmail " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+            LogText = LogText & "Error at SendNotificationEmail " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try
@@ -330,7 +330,7 @@ Public Class AlriVanServiceUpdater
 
         Try
 
-            Sid2 = TryCast(Sid.Translate(GetType(System.Security.Principal.NTAccount)), NTAccount).ToString()
+            Sid2 = Sid.Translate(GetType(NTAccount)).ToString()
             Dim DirInfo As DirectoryInfo = New DirectoryInfo(My.Application.Info.DirectoryPath)
             Dim DirSec As DirectorySecurity = New DirectorySecurity()
 
@@ -340,7 +340,7 @@ Public Class AlriVanServiceUpdater
 
             Dispose()
         Catch ex As Exception
-            LogText = LogText & "Error at AddPermissions " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+            LogText = LogText & "Error at AddPermissions " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
         End Try
     End Sub
@@ -360,7 +360,7 @@ Public Class AlriVanServiceUpdater
                 FileNameVersionsBlank = FileVersions2.Name
 
                 Dim versionInfo = FileVersionInfo.GetVersionInfo(FileNameVersions)
-                VersionsOfTheFile = versionInfo.FileVersion.Split(" ")(0).ToString
+                VersionsOfTheFile = versionInfo.FileVersion.Split(" ")(0)
                 VersionsText = VersionsText & "<tr><td>" & FileNameVersionsBlank & "</td><td style=" & Chr(34) & "text-align: center;" & Chr(34) & ">" & VersionsOfTheFile & "</td></tr>"
 
             Next
@@ -368,7 +368,7 @@ Public Class AlriVanServiceUpdater
                 FileNameVersions = FileVersions2.FullName
                 FileNameVersionsBlank = FileVersions2.Name
                 Dim versionInfo = FileVersionInfo.GetVersionInfo(FileNameVersions)
-                VersionsOfTheFile = versionInfo.FileVersion.Split(" ")(0).ToString
+                VersionsOfTheFile = versionInfo.FileVersion.Split(" ")(0)
                 VersionsText = VersionsText & "<tr><td>" & FileNameVersionsBlank & "</td><td style=" & Chr(34) & "text-align: center;" & Chr(34) & ">" & VersionsOfTheFile & "</td></tr>"
 
             Next
@@ -376,7 +376,7 @@ Public Class AlriVanServiceUpdater
             Dispose()
 
         Catch ex As Exception
-            LogText = LogText & "Error at GetVersionsOfAllFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf.ToString
+            LogText = LogText & "Error at GetVersionsOfAllFiles " & ex.ToString & " = " & Date.Now & vbCrLf & vbCrLf
             File.WriteAllText(Log, LogText)
 
         End Try

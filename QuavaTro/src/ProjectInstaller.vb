@@ -66,7 +66,7 @@ Public Class ProjectInstaller
     Private Sub ServiceInstaller1_AfterInstall(sender As Object, e As InstallEventArgs) Handles ServiceInstaller2.AfterInstall
         Dim sc As New ServiceController()
         sc.ServiceName = ServiceInstaller2.ServiceName
-        Process.Start("cmd", "/c sc failure " & sc.ServiceName.ToString & " reset=0 actions=restart/0/restart/0/restart/0")
+        Process.Start("cmd", "/c sc failure " & sc.ServiceName & " reset=0 actions=restart/0/restart/0/restart/0")
         My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Microsoft\Windows NT\CurrentVersion\AppCompatFlags\Layers", "C:\Program Files (x86)\AlriVan\AlriVanService\QuavaTro.exe", "RUNASADMIN", Microsoft.Win32.RegistryValueKind.String)
 
 
