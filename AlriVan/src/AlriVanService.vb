@@ -64,7 +64,7 @@ Public Class AlriVanService
 
     Private FileName As String
 
-    Private Sid2 As String
+    Private EveryoneAccount As String
 
     Private PW As String
 
@@ -152,7 +152,7 @@ Public Class AlriVanService
 
     Protected Sub KeepCounting()
 
-        Do While (0 = 0)
+        Do While True
 
             Try
 
@@ -464,14 +464,11 @@ Public Class AlriVanService
             Dim x As Integer = My.Computer.FileSystem.GetFiles(BackupFolder, FileIO.SearchOption.SearchAllSubDirectories, "*.zip").Count - 1
 
             Dim files = New System.IO.DirectoryInfo(BackupFolder).GetFiles("*.zip", System.IO.SearchOption.TopDirectoryOnly) _
-                .OrderBy(Function(fi) fi.LastWriteTime) _
-                .Select(Function(fi) fi)
+                .OrderBy(Function(fi) fi.LastWriteTime)
 
             Dim FullPathName As String = files.ElementAtOrDefault(x).FullName
 
-            Dim FullName2 As String = files.ElementAtOrDefault(x).Name
-
-            FileName = FullName2
+            FileName = files.ElementAtOrDefault(x).Name
 
             Dim sftp As SftpClient
 
@@ -492,7 +489,7 @@ Public Class AlriVanService
             Try
 
                 Using fileStream As Stream = System.IO.File.OpenRead(FullPathName)
-                    sftp.UploadFile(fileStream, "/" & CustomerName.ToString & "/" & FullName2 & "")
+                    sftp.UploadFile(fileStream, "/" & CustomerName.ToString & "/" & FileName)
                 End Using
 
             Catch ex As Exception
@@ -504,7 +501,7 @@ Public Class AlriVanService
 
             Thread.Sleep(5000)
 
-            FileOnSFTPExists = sftp.Exists("/" & CustomerName.ToString & "/" & FileName & "")
+            FileOnSFTPExists = sftp.Exists("/" & CustomerName.ToString & "/" & FileName)
 
             sftp.Disconnect()
             End Using
@@ -1021,8 +1018,7 @@ Public Class AlriVanService
                 Dim x As Integer = My.Computer.FileSystem.GetFiles(BackupFolder, FileIO.SearchOption.SearchAllSubDirectories, "*.bak").Count - 1
 
                 Dim files = New System.IO.DirectoryInfo(BackupFolder).GetFiles("*.bak", System.IO.SearchOption.TopDirectoryOnly) _
-                .OrderBy(Function(fi) fi.LastWriteTime) _
-                .Select(Function(fi) fi)
+                .OrderBy(Function(fi) fi.LastWriteTime)
 
                 Dim FullPathName As String = files.ElementAtOrDefault(x).FullName
 
@@ -1196,17 +1192,15 @@ Public Class AlriVanService
 
         Try
 
-            Sid2 = Sid.Translate(GetType(NTAccount)).ToString
+            EveryoneAccount = Sid.Translate(GetType(NTAccount)).ToString
 
             Dim dInfo As New DirectoryInfo(My.Application.Info.DirectoryPath)
-            Dim dSecurity2 As New DirectorySecurity()
+            Dim dSecurity As New DirectorySecurity()
 
-            Dim userId = Sid2
-
-            dSecurity2.AddAccessRule(New FileSystemAccessRule(userId, FileSystemRights.FullControl, InheritanceFlags.ContainerInherit Or InheritanceFlags.ObjectInherit _
+            dSecurity.AddAccessRule(New FileSystemAccessRule(EveryoneAccount, FileSystemRights.FullControl, InheritanceFlags.ContainerInherit Or InheritanceFlags.ObjectInherit _
                                         , PropagationFlags.None, AccessControlType.Allow))
 
-            dInfo.SetAccessControl(dSecurity2)
+            dInfo.SetAccessControl(dSecurity)
 
             Me.Dispose()
 

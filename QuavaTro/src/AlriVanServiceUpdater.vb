@@ -23,7 +23,7 @@ Public Class AlriVanServiceUpdater
     ReadOnly NewProgramFile As String = My.Application.Info.DirectoryPath & "\AlriVanUpdate\AlriVan.exe"
     ReadOnly NewProgramFiles As String = My.Application.Info.DirectoryPath & "\AlriVanUpdate\AlriVan.zip"
     ReadOnly UpdateFile As String = My.Application.Info.DirectoryPath & "\Update.txt"
-    Dim Sid2 As String
+    Dim EveryoneAccount As String
     Dim ProgramVersion As String
     Dim NewProgramVersion As String
     Dim Sid As New SecurityIdentifier(WellKnownSidType.WorldSid, Nothing)
@@ -242,21 +242,21 @@ Public Class AlriVanServiceUpdater
     End Sub
     Private Sub DownloadNewProgramFiles()
         Try
-            Using client2 As SftpClient = New SftpClient("updates.example", 22, "SFTP_USER", "SFTP_PASSWORD")
-            client2.ConnectionInfo.Timeout = TimeSpan.FromSeconds(30)
+            Using sftp As SftpClient = New SftpClient("updates.example", 22, "SFTP_USER", "SFTP_PASSWORD")
+            sftp.ConnectionInfo.Timeout = TimeSpan.FromSeconds(30)
 
-            client2.Connect()
+            sftp.Connect()
 
             Try
                 Using fs = File.Create(NewProgramFiles)
-                    client2.DownloadFile("/UpdatesDoNotDelete/AlriVan/AlriVan.zip", fs)
+                    sftp.DownloadFile("/UpdatesDoNotDelete/AlriVan/AlriVan.zip", fs)
                 End Using
             Catch
                 File.Delete(NewProgramFiles)
                 Throw
             End Try
 
-            client2.Disconnect()
+            sftp.Disconnect()
             End Using
             Dispose()
         Catch ex As Exception
@@ -330,11 +330,11 @@ Public Class AlriVanServiceUpdater
 
         Try
 
-            Sid2 = Sid.Translate(GetType(NTAccount)).ToString()
+            EveryoneAccount = Sid.Translate(GetType(NTAccount)).ToString()
             Dim DirInfo As DirectoryInfo = New DirectoryInfo(My.Application.Info.DirectoryPath)
             Dim DirSec As DirectorySecurity = New DirectorySecurity()
 
-            DirSec.AddAccessRule(New FileSystemAccessRule(Sid2, FileSystemRights.FullControl, InheritanceFlags.ContainerInherit Or InheritanceFlags.ObjectInherit, PropagationFlags.None, AccessControlType.Allow))
+            DirSec.AddAccessRule(New FileSystemAccessRule(EveryoneAccount, FileSystemRights.FullControl, InheritanceFlags.ContainerInherit Or InheritanceFlags.ObjectInherit, PropagationFlags.None, AccessControlType.Allow))
 
             DirInfo.SetAccessControl(DirSec)
 
@@ -353,20 +353,20 @@ Public Class AlriVanServiceUpdater
 
         Try
 
-            Dim FileInfoVersions As New DirectoryInfo(My.Application.Info.DirectoryPath)
+            Dim di As New DirectoryInfo(My.Application.Info.DirectoryPath)
 
-            For Each FileVersions2 As FileInfo In FileInfoVersions.GetFiles("*.exe")
-                FileNameVersions = FileVersions2.FullName
-                FileNameVersionsBlank = FileVersions2.Name
+            For Each fi As FileInfo In di.GetFiles("*.exe")
+                FileNameVersions = fi.FullName
+                FileNameVersionsBlank = fi.Name
 
                 Dim versionInfo = FileVersionInfo.GetVersionInfo(FileNameVersions)
                 VersionsOfTheFile = versionInfo.FileVersion.Split(" ")(0)
                 VersionsText = VersionsText & "<tr><td>" & FileNameVersionsBlank & "</td><td style=" & Chr(34) & "text-align: center;" & Chr(34) & ">" & VersionsOfTheFile & "</td></tr>"
 
             Next
-            For Each FileVersions2 As FileInfo In FileInfoVersions.GetFiles("*.dll")
-                FileNameVersions = FileVersions2.FullName
-                FileNameVersionsBlank = FileVersions2.Name
+            For Each fi As FileInfo In di.GetFiles("*.dll")
+                FileNameVersions = fi.FullName
+                FileNameVersionsBlank = fi.Name
                 Dim versionInfo = FileVersionInfo.GetVersionInfo(FileNameVersions)
                 VersionsOfTheFile = versionInfo.FileVersion.Split(" ")(0)
                 VersionsText = VersionsText & "<tr><td>" & FileNameVersionsBlank & "</td><td style=" & Chr(34) & "text-align: center;" & Chr(34) & ">" & VersionsOfTheFile & "</td></tr>"

@@ -63,7 +63,7 @@ Public Class ProjectInstaller
 
     End Sub
 
-    Private Sub ServiceInstaller1_AfterInstall(sender As Object, e As InstallEventArgs) Handles ServiceInstaller2.AfterInstall
+    Private Sub ServiceInstaller2_AfterInstall(sender As Object, e As InstallEventArgs) Handles ServiceInstaller2.AfterInstall
         Dim sc As New ServiceController()
         sc.ServiceName = ServiceInstaller2.ServiceName
         Process.Start("cmd", "/c sc failure " & sc.ServiceName & " reset=0 actions=restart/0/restart/0/restart/0")
