@@ -7,9 +7,8 @@ Public Class Form1
     Dim strHostName As String
     Dim strIPAddress As String
     Dim Server As String
-    Dim literal As String
     Dim pos As Integer
-    Dim substring As String
+    Dim ServerHost As String
     Dim DotNetVersion As String
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         Dim keyRead As RegistryKey
@@ -26,20 +25,18 @@ Public Class Form1
         ' for example "PC01\SQLEXPRESS" gives "PC01".
         If Server.Contains("\") = True Then
             Try
-                literal = Server
-                pos = literal.IndexOf("\")
-                substring = literal.Substring(0, pos)
+                pos = Server.IndexOf("\")
+                ServerHost = Server.Substring(0, pos)
             Catch
             End Try
         ElseIf Server.Contains("/") = True Then
             Try
-                literal = Server
-                pos = literal.IndexOf("/")
-                substring = literal.Substring(0, pos)
+                pos = Server.IndexOf("/")
+                ServerHost = Server.Substring(0, pos)
             Catch
             End Try
         Else
-            substring = Server
+            ServerHost = Server
         End If
         Try
             strHostName = Dns.GetHostName()
@@ -48,7 +45,7 @@ Public Class Form1
         End Try
         ' Server was upper-cased when read, so every candidate is upper-cased too, including the
         ' literal "(local)".
-        If substring.Equals(strHostName?.ToUpper) Or substring.Equals(strIPAddress?.ToUpper) Or substring = "(local)".ToUpper Then
+        If ServerHost.Equals(strHostName?.ToUpper) Or ServerHost.Equals(strIPAddress?.ToUpper) Or ServerHost = "(local)".ToUpper Then
             Label5.ForeColor = Color.Green
             Label5.Text = "✔"
         Else
