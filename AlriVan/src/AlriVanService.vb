@@ -629,17 +629,15 @@ Public Class AlriVanService
                 NotificationText = NotificationText & "<tr><td>Process done without issues</td><td style=""text-align: center; color:#FF0000;"">✘</td></tr>"
             End If
 
-            Try
+            Dim builder As New Limilabs.Mail.MailBuilder()
 
-                Dim builder As New Limilabs.Mail.MailBuilder()
+            builder.From.Add(New MailBox("notifications@mailer-host.example", "BELMEVEX AutoCrib Backups"))
 
-                builder.From.Add(New MailBox("notifications@mailer-host.example", "BELMEVEX AutoCrib Backups"))
+            If Errors = 0 Then
 
-                If Errors = 0 Then
-
-                    builder.[To].Add(New Limilabs.Mail.Headers.MailBox("info@service-desk.example"))
-                    builder.Subject = "Backup creation notification - " & CustomerName.ToString
-                    builder.Html = "<html>" & vbCrLf &
+                builder.[To].Add(New Limilabs.Mail.Headers.MailBox("info@service-desk.example"))
+                builder.Subject = "Backup creation notification - " & CustomerName.ToString
+                builder.Html = "<html>" & vbCrLf &
          "<body>" & vbCrLf &
          "<h3>The backup has been created successfully on " & System.DateTime.Now.ToString("dd/MM/yyyy") & " at the end user " & CustomerName.ToString & ".</h3>" & vbCrLf &
          "<br>" & vbCrLf &
@@ -656,13 +654,13 @@ Public Class AlriVanService
          "</body>" & vbCrLf &
          "</html>"
 
-                Else
+            Else
 
-                    builder.[To].Add(New Limilabs.Mail.Headers.MailBox(EmailRecipient))
-                    builder.[Cc].Add(New Limilabs.Mail.Headers.MailBox("info@service-desk.example"))
-                    builder.Subject = "Backup problems notification - " & CustomerName.ToString
+                builder.[To].Add(New Limilabs.Mail.Headers.MailBox(EmailRecipient))
+                builder.[Cc].Add(New Limilabs.Mail.Headers.MailBox("info@service-desk.example"))
+                builder.Subject = "Backup problems notification - " & CustomerName.ToString
 
-                    builder.Html = "<html>" & vbCrLf &
+                builder.Html = "<html>" & vbCrLf &
          "<body>" & vbCrLf &
          "<h3>The backup task has had problems on " & System.DateTime.Now.ToString("dd/MM/yyyy") & " at the end user " & CustomerName.ToString & ".</h3>" & vbCrLf &
          "<br>" & vbCrLf &
@@ -699,26 +697,20 @@ Public Class AlriVanService
          "</body>" & vbCrLf &
          "</html>"
 
-                End If
+            End If
 
-                Dim email = builder.Create()
+            Dim email = builder.Create()
 
-                Using smtpClient = New Smtp()
+            Using smtpClient = New Smtp()
 
-                    smtpClient.SSLConfiguration.EnabledSslProtocols = SslProtocols.Tls12
-                    smtpClient.Connect("mail.agenturserver.de")
-                    smtpClient.StartTLS()
-                    smtpClient.UseBestLogin("notifications@mailer-host.example", "<SMTP_PASSWORD>")
-                    smtpClient.SendMessage(email)
-                    smtpClient.Close()
+                smtpClient.SSLConfiguration.EnabledSslProtocols = SslProtocols.Tls12
+                smtpClient.Connect("mail.agenturserver.de")
+                smtpClient.StartTLS()
+                smtpClient.UseBestLogin("notifications@mailer-host.example", "<SMTP_PASSWORD>")
+                smtpClient.SendMessage(email)
+                smtpClient.Close()
 
-                End Using
-
-            Catch
-
-                Throw
-
-            End Try
+            End Using
 
             Me.Dispose()
 
