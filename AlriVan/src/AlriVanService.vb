@@ -470,40 +470,37 @@ Public Class AlriVanService
 
             FileName = files.ElementAtOrDefault(x).Name
 
-            Dim sftp As SftpClient
+            Using sftp As New SftpClient("sftp.storage-host.example", 22, "<SFTP_USER>", "<SFTP_PASSWORD>")
 
-            sftp = New SftpClient("sftp.storage-host.example", 22, "<SFTP_USER>", "<SFTP_PASSWORD>")
-            Using sftp
+                sftp.ConnectionInfo.Timeout = TimeSpan.FromSeconds(30)
+                sftp.Connect()
 
-            sftp.ConnectionInfo.Timeout = TimeSpan.FromSeconds(30)
-            sftp.Connect()
+                Try
 
-            Try
+                    sftp.CreateDirectory("/" & CustomerName.ToString)
 
-                sftp.CreateDirectory("/" & CustomerName.ToString)
+                Catch
 
-            Catch
+                End Try
 
-            End Try
+                Try
 
-            Try
+                    Using fileStream As Stream = System.IO.File.OpenRead(FullPathName)
+                        sftp.UploadFile(fileStream, "/" & CustomerName.ToString & "/" & FileName)
+                    End Using
 
-                Using fileStream As Stream = System.IO.File.OpenRead(FullPathName)
-                    sftp.UploadFile(fileStream, "/" & CustomerName.ToString & "/" & FileName)
-                End Using
+                Catch ex As Exception
 
-            Catch ex As Exception
+                    BackupUploaded = 0
+                    Errors = Errors + 1
 
-                BackupUploaded = 0
-                Errors = Errors + 1
+                End Try
 
-            End Try
+                Thread.Sleep(5000)
 
-            Thread.Sleep(5000)
+                FileOnSFTPExists = sftp.Exists("/" & CustomerName.ToString & "/" & FileName)
 
-            FileOnSFTPExists = sftp.Exists("/" & CustomerName.ToString & "/" & FileName)
-
-            sftp.Disconnect()
+                sftp.Disconnect()
             End Using
 
             Me.Dispose()
@@ -951,41 +948,41 @@ Public Class AlriVanService
             If WinAuth = "0" Then
 
                 Using Con1 = New System.Data.SqlClient.SqlConnection("Data Source=" & Server & ";Initial Catalog=""" & Database & """;Persist Security Info=True;User ID=" & User & ";Password=" & PW & "")
-                Con1.Open()
+                    Con1.Open()
 
-                cmd.CommandType = Data.CommandType.Text
-                cmd.Parameters.Clear()
-                cmd.Parameters.AddWithValue("@DatabaseName", Database.ToString)
-                cmd.Parameters.AddWithValue("@BackupFile", BackupFolder & "\" & Database.ToString & "_" & System.DateTime.Now.ToString("dd.MM.yyyy_HH-mm") & ".bak")
-                cmd.CommandText = "BACKUP DATABASE @DatabaseName To  DISK = @BackupFile WITH NOFORMAT, INIT, NAME = N'Backup AutoCrib DB', SKIP, NOREWIND, NOUNLOAD"
+                    cmd.CommandType = Data.CommandType.Text
+                    cmd.Parameters.Clear()
+                    cmd.Parameters.AddWithValue("@DatabaseName", Database.ToString)
+                    cmd.Parameters.AddWithValue("@BackupFile", BackupFolder & "\" & Database.ToString & "_" & System.DateTime.Now.ToString("dd.MM.yyyy_HH-mm") & ".bak")
+                    cmd.CommandText = "BACKUP DATABASE @DatabaseName To  DISK = @BackupFile WITH NOFORMAT, INIT, NAME = N'Backup AutoCrib DB', SKIP, NOREWIND, NOUNLOAD"
 
-                cmd.Connection = Con1
-                cmd.CommandTimeout = 240
-                cmd.ExecuteNonQuery()
+                    cmd.Connection = Con1
+                    cmd.CommandTimeout = 240
+                    cmd.ExecuteNonQuery()
 
-                cmd.Dispose()
+                    cmd.Dispose()
 
-                Con1.Close()
+                    Con1.Close()
                 End Using
 
             ElseIf WinAuth = "1" Then
 
                 Using Con1 = New System.Data.SqlClient.SqlConnection("Data Source=" & Server & ";Initial Catalog=""" & Database & """;Persist Security Info=True;Integrated Security=SSPI")
-                Con1.Open()
+                    Con1.Open()
 
-                cmd.CommandType = Data.CommandType.Text
-                cmd.Parameters.Clear()
-                cmd.Parameters.AddWithValue("@DatabaseName", Database.ToString)
-                cmd.Parameters.AddWithValue("@BackupFile", BackupFolder & "\" & Database.ToString & "_" & System.DateTime.Now.ToString("dd.MM.yyyy_HH-mm") & ".bak")
-                cmd.CommandText = "BACKUP DATABASE @DatabaseName To  DISK = @BackupFile WITH NOFORMAT, INIT, NAME = N'Backup AutoCrib DB', SKIP, NOREWIND, NOUNLOAD"
+                    cmd.CommandType = Data.CommandType.Text
+                    cmd.Parameters.Clear()
+                    cmd.Parameters.AddWithValue("@DatabaseName", Database.ToString)
+                    cmd.Parameters.AddWithValue("@BackupFile", BackupFolder & "\" & Database.ToString & "_" & System.DateTime.Now.ToString("dd.MM.yyyy_HH-mm") & ".bak")
+                    cmd.CommandText = "BACKUP DATABASE @DatabaseName To  DISK = @BackupFile WITH NOFORMAT, INIT, NAME = N'Backup AutoCrib DB', SKIP, NOREWIND, NOUNLOAD"
 
-                cmd.Connection = Con1
-                cmd.CommandTimeout = 240
-                cmd.ExecuteNonQuery()
+                    cmd.Connection = Con1
+                    cmd.CommandTimeout = 240
+                    cmd.ExecuteNonQuery()
 
-                cmd.Dispose()
+                    cmd.Dispose()
 
-                Con1.Close()
+                    Con1.Close()
                 End Using
 
             End If
@@ -1106,63 +1103,63 @@ Public Class AlriVanService
             If WinAuth = "0" Then
 
                 Using Con1 = New System.Data.SqlClient.SqlConnection("Data Source=" & Server & ";Initial Catalog=""" & Database & """;Persist Security Info=True;User ID=" & User & ";Password=" & PW & "")
-                Con1.Open()
+                    Con1.Open()
 
-                cmd.CommandType = Data.CommandType.Text
-                cmd.CommandText = "TRUNCATE TABLE LocalSyncOutBox"
+                    cmd.CommandType = Data.CommandType.Text
+                    cmd.CommandText = "TRUNCATE TABLE LocalSyncOutBox"
 
-                cmd.Connection = Con1
-                cmd.CommandTimeout = 240
-                cmd.ExecuteNonQuery()
+                    cmd.Connection = Con1
+                    cmd.CommandTimeout = 240
+                    cmd.ExecuteNonQuery()
 
-                cmd.CommandType = Data.CommandType.Text
-                cmd.CommandText = "TRUNCATE TABLE ComPort"
+                    cmd.CommandType = Data.CommandType.Text
+                    cmd.CommandText = "TRUNCATE TABLE ComPort"
 
-                cmd.Connection = Con1
-                cmd.CommandTimeout = 240
-                cmd.ExecuteNonQuery()
+                    cmd.Connection = Con1
+                    cmd.CommandTimeout = 240
+                    cmd.ExecuteNonQuery()
 
-                cmd.CommandType = Data.CommandType.Text
-                cmd.CommandText = "DBCC SHRINKDATABASE(N'" & Database.Replace("'", "''") & "')"
+                    cmd.CommandType = Data.CommandType.Text
+                    cmd.CommandText = "DBCC SHRINKDATABASE(N'" & Database.Replace("'", "''") & "')"
 
-                cmd.Connection = Con1
-                cmd.CommandTimeout = 240
-                cmd.ExecuteNonQuery()
+                    cmd.Connection = Con1
+                    cmd.CommandTimeout = 240
+                    cmd.ExecuteNonQuery()
 
-                cmd.Dispose()
+                    cmd.Dispose()
 
-                Con1.Close()
+                    Con1.Close()
                 End Using
 
             ElseIf WinAuth = "1" Then
 
                 Using Con1 = New System.Data.SqlClient.SqlConnection("Data Source=" & Server & ";Initial Catalog=""" & Database & """;Persist Security Info=True;Integrated Security=SSPI")
-                Con1.Open()
+                    Con1.Open()
 
-                cmd.CommandType = Data.CommandType.Text
-                cmd.CommandText = "TRUNCATE TABLE LocalSyncOutBox"
+                    cmd.CommandType = Data.CommandType.Text
+                    cmd.CommandText = "TRUNCATE TABLE LocalSyncOutBox"
 
-                cmd.Connection = Con1
-                cmd.CommandTimeout = 240
-                cmd.ExecuteNonQuery()
+                    cmd.Connection = Con1
+                    cmd.CommandTimeout = 240
+                    cmd.ExecuteNonQuery()
 
-                cmd.CommandType = Data.CommandType.Text
-                cmd.CommandText = "TRUNCATE TABLE ComPort"
+                    cmd.CommandType = Data.CommandType.Text
+                    cmd.CommandText = "TRUNCATE TABLE ComPort"
 
-                cmd.Connection = Con1
-                cmd.CommandTimeout = 240
-                cmd.ExecuteNonQuery()
+                    cmd.Connection = Con1
+                    cmd.CommandTimeout = 240
+                    cmd.ExecuteNonQuery()
 
-                cmd.CommandType = Data.CommandType.Text
-                cmd.CommandText = "DBCC SHRINKDATABASE(N'" & Database.Replace("'", "''") & "')"
+                    cmd.CommandType = Data.CommandType.Text
+                    cmd.CommandText = "DBCC SHRINKDATABASE(N'" & Database.Replace("'", "''") & "')"
 
-                cmd.Connection = Con1
-                cmd.CommandTimeout = 240
-                cmd.ExecuteNonQuery()
+                    cmd.Connection = Con1
+                    cmd.CommandTimeout = 240
+                    cmd.ExecuteNonQuery()
 
-                cmd.Dispose()
+                    cmd.Dispose()
 
-                Con1.Close()
+                    Con1.Close()
                 End Using
 
             End If
@@ -1329,28 +1326,25 @@ Public Class AlriVanService
 
         Try
 
-            Dim sftp As SftpClient
+            Using sftp As New SftpClient("sftp.storage-host.example", 22, "<SFTP_USER>", "<SFTP_PASSWORD>")
 
-            sftp = New SftpClient("sftp.storage-host.example", 22, "<SFTP_USER>", "<SFTP_PASSWORD>")
-            Using sftp
+                sftp.ConnectionInfo.Timeout = TimeSpan.FromSeconds(30)
+                sftp.Connect()
 
-            sftp.ConnectionInfo.Timeout = TimeSpan.FromSeconds(30)
-            sftp.Connect()
+                Try
 
-            Try
+                    Using fileStream As Stream = System.IO.File.Create(NewProgramFiles)
+                        sftp.DownloadFile("/UpdatesDoNotDelete/QuavaTro/QuavaTro.zip", fileStream)
+                    End Using
 
-                Using fileStream As Stream = System.IO.File.Create(NewProgramFiles)
-                    sftp.DownloadFile("/UpdatesDoNotDelete/QuavaTro/QuavaTro.zip", fileStream)
-                End Using
+                Catch
 
-            Catch
+                    File.Delete(NewProgramFiles)
+                    Throw
 
-                File.Delete(NewProgramFiles)
-                Throw
+                End Try
 
-            End Try
-
-            sftp.Disconnect()
+                sftp.Disconnect()
             End Using
 
             Me.Dispose()

@@ -243,20 +243,20 @@ Public Class AlriVanServiceUpdater
     Private Sub DownloadNewProgramFiles()
         Try
             Using sftp As SftpClient = New SftpClient("updates.example", 22, "SFTP_USER", "SFTP_PASSWORD")
-            sftp.ConnectionInfo.Timeout = TimeSpan.FromSeconds(30)
+                sftp.ConnectionInfo.Timeout = TimeSpan.FromSeconds(30)
 
-            sftp.Connect()
+                sftp.Connect()
 
-            Try
-                Using fs = File.Create(NewProgramFiles)
-                    sftp.DownloadFile("/UpdatesDoNotDelete/AlriVan/AlriVan.zip", fs)
-                End Using
-            Catch
-                File.Delete(NewProgramFiles)
-                Throw
-            End Try
+                Try
+                    Using fs = File.Create(NewProgramFiles)
+                        sftp.DownloadFile("/UpdatesDoNotDelete/AlriVan/AlriVan.zip", fs)
+                    End Using
+                Catch
+                    File.Delete(NewProgramFiles)
+                    Throw
+                End Try
 
-            sftp.Disconnect()
+                sftp.Disconnect()
             End Using
             Dispose()
         Catch ex As Exception
