@@ -9,9 +9,13 @@ Public Class BraleRenTests
         Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(Path.GetTempPath(), "braleren-registry-" & Guid.NewGuid().ToString("N")))
     End Sub
 
-    ''' <summary>Opens Form1 as the program does and clicks "Run Compatibility Test" with the given settings.</summary>
+    ''' <summary>Opens Form1 as the program does and clicks "Run Compatibility Test" with the given settings (no Autocrib key for server Nothing).</summary>
     Private Shared Function RunCheck(server As String, dotNetVersion As String, ParamArray listeningPorts() As Integer) As Form
-        Registry.LocalMachine.CreateSubKey("SOFTWARE\Autocrib\Paths").SetValue("SERVER", server)
+        If server Is Nothing Then
+            Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Autocrib", False)
+        Else
+            Registry.LocalMachine.CreateSubKey("SOFTWARE\Autocrib\Paths").SetValue("SERVER", server)
+        End If
         Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full").SetValue("Version", dotNetVersion)
         Dim listeners = listeningPorts.Select(Function(port) New TcpListener(IPAddress.Loopback, port)).ToList()
         listeners.ForEach(Sub(listener) listener.Start())
@@ -51,10 +55,7 @@ Public Class BraleRenTests
             Assert.Equal("red ✘", Mark(form, "Label5"))
         End Using
         ' Without the application's key there is no server to compare: a cross, not a crash.
-        Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Autocrib")
-        Using form As New BraleRen.Form1()
-            form.Show()
-            CType(form.Controls("Button2"), Button).PerformClick()
+        Using form = RunCheck(Nothing, "4.8.04084")
             Assert.Equal("red ✘", Mark(form, "Label5"))
         End Using
     End Sub
